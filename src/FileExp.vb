@@ -304,6 +304,94 @@ GetExplanation2End:
     End Function
 
 
+    Public Function ExportData(SAFConnect As SAFTypeLibNET.ISAFConnect, SAFObject As SAFTypeLibNET.ISAFObject, Selection As Object, FileName As String) As Boolean Implements SAFPluginNET.ISAFImportExportNET.ExportData
+        Dim DlgParams As SAFParamsTypeLib.ISAFParams, Params As SAFParamsTypeLib.ISAFParams
+        Dim GRComment As SAFTypeLibNET.ISAFObject, SAFFile As SAFTypeLibNET.ISAFObject
+        Dim id As Object, LinkedFile As Object, Target As String
+        Dim Answer As Boolean, Count As Integer
+
+        mSAFConnect = SAFConnect
+        mSAFObj = SAFObject
+        SystemDateFormat = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
+        mErrText = ""
+        Try
+            'FileName is the folder chosen in the host's folder dialog
+            If Not IO.Directory.Exists(FileName) Then
+                mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyQuestion, UIStrings.SStr(UIStrings.safStrings.str_FolderNotExistAskCreate, FileName), Nothing, Answer)
+                If Not Answer Then Return False
+                IO.Directory.CreateDirectory(FileName)
+            ElseIf IO.Directory.EnumerateFileSystemEntries(FileName).Any() Then
+                mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyQuestion, UIStrings.SStr(UIStrings.safStrings.str_FolderNotEmpty), Nothing, Answer)
+                If Not Answer Then Return False
+            End If
+
+            'Options dialog, mCB keeps one of the Include boxes on
+            DlgParams = CreateParams()
+            ParamsValue(DlgParams, "IncludeBaseFiles", "Caption") = UIStrings.SStr(UIStrings.safStrings.str_IncludeBaseFiles)
+            ParamsValue(DlgParams, "IncludeBaseFiles", "Value") = 1
+            ParamsValue(DlgParams, "IncludeOSFiles", "Caption") = UIStrings.SStr(UIStrings.safStrings.str_IncludeOSFiles)
+            ParamsValue(DlgParams, "IncludeOSFiles", "Value") = 1
+            ParamsValue(DlgParams, "FileNameTemplate", "Caption") = UIStrings.SStr(UIStrings.safStrings.str_FileNameTemplate)
+            ParamsValue(DlgParams, "FileNameTemplate", "Value") = "SAFFile.Name"
+            mCB = New ScriptProxy.SAFCBProxy
+            ParamsValue(DlgParams, "Callback") = mCB
+            Answer = False
+            mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyParams, UIStrings.SStr(UIStrings.safStrings.str_SAFFileExport), DlgParams, Answer)
+            If Not Answer Then Return False
+
+            mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyProgress, UIStrings.SStr(UIStrings.safStrings.str_ExportingData), Nothing, Answer)
+            For Each id In Selection
+                GRComment = mSAFConnect.Parent.InitObject("GRComment", "", mSAFObj.SAFType & "=?", "", SAFTypeLibNET.SAFRecordSetType.safRecordSetTypeDynaset, id)
+                Do While Not GRComment.EOF
+                    SAFFile = GRComment.Field("SAFFile")
+                    If Not SAFFile Is Nothing Then
+                        'A linked file has the path of the physical file, a stored one its data
+                        LinkedFile = SAFFile.Field("FileName")
+                        If CType(ParamsValue(DlgParams, If(LinkedFile Is Nothing, "IncludeBaseFiles", "IncludeOSFiles"), "Value"), Integer) = False Then
+                            'This kind of file is not included
+                        ElseIf Not LinkedFile Is Nothing AndAlso Not IO.File.Exists(LinkedFile) Then
+                            mErrText = mErrText & vbCrLf & LinkedFile
+                        Else
+                            mCommentID = GRComment.Field("ID")
+                            mExtension = Mid(IO.Path.GetExtension(SAFFile.Field("Name")), 2)
+                            Params = CreateParams()
+                            ParamsValue(Params, "Explanation") = ParamsValue(DlgParams, "FileNameTemplate", "Value")
+                            ParamsValue(Params, "ID") = id
+                            ParamsValue(Params, "DocObj") = mSAFObj
+                            Target = IO.Path.Combine(FileName, ReplaceFileNameChars(GetExplanation(Params)) & "." & mExtension)
+                            Answer = True
+                            If IO.File.Exists(Target) Then mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyQuestion, UIStrings.SStr(UIStrings.safStrings.str_OverwriteFile, Target), Nothing, Answer)
+                            If Answer Then
+                                Try
+                                    If LinkedFile Is Nothing Then
+                                        IO.File.WriteAllBytes(Target, SAFFile.Field("Data"))
+                                    Else
+                                        IO.File.Copy(LinkedFile, Target, True)
+                                    End If
+                                    Count = Count + 1
+                                Catch
+                                    mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyError, UIStrings.SStr(UIStrings.safStrings.str_FileExpError, Target, id), Nothing, Answer)
+                                End Try
+                            End If
+                        End If
+                    End If
+                    GRComment.MoveNext()
+                Loop
+            Next
+
+            If mErrText <> "" Then mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyMessage, UIStrings.SStr(UIStrings.safStrings.str_FileNotFound) & mErrText, Nothing, Answer)
+            If Count > 0 Then
+                mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyMessage, UIStrings.SStr(UIStrings.safStrings.str_ExportOK, Count), Nothing, Answer)
+            Else
+                mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyMessage, UIStrings.SStr(UIStrings.safStrings.str_NoData), Nothing, Answer)
+            End If
+            Return True
+        Catch ex As Exception
+            mCallback.Notify(0, SAFTypeLibNET.enuSAFNotifies.safNotifyError, UIStrings.SStr(UIStrings.safStrings.str_ExpDataError) & ex.Message, Nothing, Answer)
+            Return False
+        End Try
+    End Function
+
     Public Function ImportData(SAFConnect As SAFTypeLibNET.ISAFConnect, FileName As String) As Object Implements SAFPluginNET.ISAFImportExportNET.ImportData
         ImportData = Nothing
     End Function
