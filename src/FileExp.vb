@@ -243,7 +243,6 @@ GetExplanation2End:
         On Error Resume Next
 
         MDoc = Nothing
-        mSAFConnect = Nothing
         NewObj = Nothing
 
         If Not sb Is Nothing Then
