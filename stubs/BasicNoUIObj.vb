@@ -1,9 +1,5 @@
 ' Stand-in for the WinWrap Basic script engine (WinWrap.Basic.BasicNoUIObj): the script is compiled
 ' as Visual Basic with Microsoft.CodeAnalysis.VisualBasic and its functions are called through reflection.
-Imports System.IO
-Imports System.Reflection
-Imports Microsoft.CodeAnalysis
-Imports Microsoft.CodeAnalysis.VisualBasic
 
 Namespace WinWrap.Basic
 

@@ -1,9 +1,5 @@
 ' Stand-in for the host program's database: SAFConnect, SAFEngine and SAFObject keep records in
 ' memory, read from a data file with one record a line: SAFType;Field=Value;Field=Value.
-Imports System.Globalization
-Imports System.IO
-Imports System.Text
-Imports SAFTypeLibNET
 
 Namespace SAFHost
 

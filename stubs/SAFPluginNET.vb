@@ -1,6 +1,5 @@
 ' Stand-in for the host program's plug-in contract Mellaria.SAF.SAFPluginNET: what the host
 ' calls on a plug-in library (ISAFPluginNET) and on the import/export object it creates.
-Imports SAFTypeLibNET
 
 Namespace Mellaria.SAF.SAFPluginNET
 

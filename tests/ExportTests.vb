@@ -1,5 +1,3 @@
-Imports System.IO
-
 ' Exports through CreatePlugin and ExportData, answering the questions and the dialog as a host's user would.
 Public Class ExportTests
     Implements ISAFCallback, IDisposable
