@@ -10,8 +10,8 @@ Module Program
             If eNotify = enuSAFNotifies.safNotifyQuestion Then Result = LCase(ReadAnswer()) Like "y*"
             If eNotify <> enuSAFNotifies.safNotifyParams Then Return
             Dim Dialog As ISAFParams = vParam, Changed As Boolean
-            For Each Name As String In Dialog.Names.ToList()
-                If Not TypeOf Dialog(Name) Is ISAFParams Then Continue For
+            Dim Controls As List(Of String) = Dialog.Names.Where(Function(N) TypeOf Dialog(N) Is ISAFParams).ToList()
+            For Each Name As String In Controls
                 Console.Write(ParamsValue(Dialog, Name, "Caption") & " [" & ParamsValue(Dialog, Name, "Value") & "]: ")
                 Dim Line As String = ReadAnswer()
                 If Line = "" Then Continue For
@@ -19,7 +19,7 @@ Module Program
                 Changed = False
                 CType(Dialog("Callback"), ISAFCallback).Notify(0, enuSAFNotifies.safNotifyParamChanged, Name, Dialog, Changed)
                 If Changed Then
-                    For Each Control As String In Dialog.Names.Where(Function(N) TypeOf Dialog(N) Is ISAFParams)
+                    For Each Control As String In Controls
                         Console.WriteLine("  " & ParamsValue(Dialog, Control, "Caption") & " = " & ParamsValue(Dialog, Control, "Value"))
                     Next
                 End If

@@ -67,7 +67,7 @@ Namespace SAFHost
         End Function
 
         Public Function newISAFParams() As SAFParamsTypeLib.ISAFParams Implements ISAFEngine.newISAFParams
-            Return New SAFParamsTypeLib.SAFParams()
+            Return Mellaria.SAF.ServFunctions.CreateParams()
         End Function
 
         Public Function NewObject(ClassName As String) As Object Implements ISAFEngine.NewObject
