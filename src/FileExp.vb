@@ -117,7 +117,7 @@ Public Class FileExp
             If ExplArr(p) <> "" Then
                 If Left(ExplArr(p), 1) = "'" AndAlso Right(ExplArr(p), 1) = "'" Then
                     'We have a string hardcoded
-                    SaveString = SaveString & Mid(ExplArr(p), 2, Len(ExplArr(p)) - 2)
+                    SaveString = SaveString & Mid(ExplArr(p), 2, Math.Max(Len(ExplArr(p)) - 2, 0))
                 Else
                     If InStr(1, ExplArr(p), ".", CompareMethod.Binary) > 0 Then
                         Dot = 1
@@ -196,6 +196,7 @@ GetExplanationEnd:
         explanation = ""
 
         GRString = ""
+        On Error GoTo GetExplanation2End
 
 
 
