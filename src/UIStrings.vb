@@ -41,10 +41,9 @@ Friend Module UIStrings
     Dim strArray(,) As String
 
     Public Sub LoadSAFStrings()
-        ' The first bound 23 equals str_Last, so every ID up to str_Last has a row. A new ID
-        ' goes before str_Last and needs this bound raised. The second bound must cover the
-        ' language values used as column indexes.
-        ReDim strArray(23, 5)
+        ' The first bound is str_Last, so every ID up to str_Last has a row. The second bound
+        ' must cover the language values used as column indexes.
+        ReDim strArray(safStrings.str_Last, 5)
 
         Map_Str(safStrings.str_ExportOK, _
       "Data export finished" & vbNewLine & _
