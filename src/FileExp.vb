@@ -74,9 +74,9 @@ Public Class FileExp
     Private Function GetExplanation(ByRef Params As SAFParamsTypeLib.ISAFParams) As String
         Dim p As Integer, J As Integer
         Dim Dot As Integer, intPos As Integer
-        Dim SaveString As String, GRString As String, Explanation As String
+        Dim SaveString As String, Explanation As String
         Dim id As Integer
-        Dim e As String = "", MDoc As SAFTypeLibNET.ISAFObject
+        Dim MDoc As SAFTypeLibNET.ISAFObject
         Dim NewParams As SAFParamsTypeLib.ISAFParams
         Dim Fld As Object
         Dim R_Obj As SAFTypeLibNET.ISAFObject
@@ -88,7 +88,6 @@ Public Class FileExp
         Explanation = ""
         Dim ExplArr(20) As String
 
-        GRString = ""
         GRComment = Nothing
         SaveString = ""
         OutFld = ""
@@ -110,7 +109,7 @@ Public Class FileExp
         If mCommentID Then
             GRComment = mSAFConnect.Parent.InitObject("GRComment", "", "ID=" & mCommentID, "", SAFTypeLibNET.SAFRecordSetType.safRecordSetTypeDynaset)
         End If
-        R_Obj = mSAFConnect.Parent.InitObject(MDoc.SAFType, "", "ID=" & CType(id, String), "", SAFTypeLibNET.SAFRecordSetType.safRecordSetTypeDynaset)
+        R_Obj = mSAFConnect.Parent.InitObject(MDoc.SAFType, "", "ID=" & id, "", SAFTypeLibNET.SAFRecordSetType.safRecordSetTypeDynaset)
 
         For p = 0 To J
             ExplArr(p) = Trim(ExplArr(p))
@@ -154,7 +153,7 @@ Public Class FileExp
                         End If
                         If objc.Fields(OutFld).FType = SAFTypeLibNET.SAFDataType.safDataTypeDate Then
                             If CType(ParamsValue(Params, "IsNotCommentDate"), Boolean) = True Then
-                                SaveString = SaveString & CType(Vb6Format(Day(Fld), "00"), String) & CType(Vb6Format(Month(Fld), "00"), String) & Right(CType(Year(Fld), String), 2)
+                                SaveString = SaveString & Vb6Format(Day(Fld), "00") & Vb6Format(Month(Fld), "00") & Right(CType(Year(Fld), String), 2)
                             Else
                                 If IsDate(Fld) Then
                                     If CDate(Fld) > #12/30/1899# Then
@@ -178,8 +177,7 @@ Public Class FileExp
                 End If
             End If
         Next
-        GRString = SaveString
-        GetExplanation = Replace(GRString, "'", "")
+        GetExplanation = Replace(SaveString, "'", "")
 GetExplanationEnd:
         On Error Resume Next
         R_Obj = Nothing
